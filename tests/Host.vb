@@ -11,33 +11,29 @@ Imports Excel = Microsoft.Office.Interop.Excel
 Friend Module Host
     Friend Const DialogButton As String = "関数グラフ(&U)..."
     Friend ReadOnly Messages As New List(Of String)
-    Private ui As Control
 
+    ''' <summary>Runs the steps in a message loop of their own thread, and ends the loop after them.</summary>
     Friend Sub OnUiThread(ByVal steps As Action)
-        If ui Is Nothing Then
-            Dim ready As New ManualResetEventSlim
-            Dim loopThread As New Thread(
-                Sub()
-                    ui = New Control
-                    Dim handle = ui.Handle
-                    Dim boxes As New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
-                    AddHandler boxes.Tick, AddressOf CloseMessageBoxes
-                    ready.Set()
-                    Application.Run()
-                End Sub)
-            loopThread.IsBackground = True
-            loopThread.Start()
-            ready.Wait()
-        End If
         Dim failure As Exception = Nothing
-        ui.Invoke(New MethodInvoker(
+        Dim loopThread As New Thread(
             Sub()
-                Try
-                    steps()
-                Catch e As Exception
-                    failure = e
-                End Try
-            End Sub))
+                Dim boxes As New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
+                AddHandler boxes.Tick, AddressOf CloseMessageBoxes
+                Dim start As New System.Windows.Forms.Timer With {.Interval = 1, .Enabled = True}
+                AddHandler start.Tick,
+                    Sub()
+                        start.Stop()
+                        Try
+                            steps()
+                        Catch e As Exception
+                            failure = e
+                        End Try
+                        Application.ExitThread()
+                    End Sub
+                Application.Run()
+            End Sub)
+        loopThread.Start()
+        loopThread.Join()
         If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
     End Sub
 
@@ -77,11 +73,12 @@ Friend Module Host
         Return owner.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner)
     End Function
 
-    ''' <summary>Loads the add-in, opens the graph window from the menu and types text into A1.</summary>
+    ''' <summary>Loads the add-in, opens the graph window from the menu and types text into A1; the messages so far are dropped.</summary>
     Friend Function TypeIntoA1(ByVal text As String) As Excel.Application
         Dim excelApp As New Excel.Application
         LoadAddIn(excelApp)
         ClickMenu(excelApp)
+        Messages.Clear()
         excelApp.TypeIntoActiveCell(text)
         Return excelApp
     End Function
