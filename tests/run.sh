@@ -9,11 +9,13 @@ runner=$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.consol
 export LANG=ja_JP.UTF-8
 passed=0 failed=0
 for test in $(grep -ohP '<(Fact|Theory)> Public Sub \K\w+' tests/*.vb); do
-    if HOME=$(mktemp -d) xvfb-run -a mono "$runner" tests/bin/Debug/net48/Tests.dll -method "*.$test" -parallel none -noshadow -noappdomain; then
+    home=$(mktemp -d)
+    if HOME=$home xvfb-run -a mono "$runner" tests/bin/Debug/net48/Tests.dll -method "*.$test" -parallel none -noshadow -noappdomain; then
         passed=$((passed + 1))
     else
         failed=$((failed + 1))
     fi
+    rm -rf "$home"
 done
 echo "$passed passed, $failed failed"
 [ "$failed" = 0 ]
