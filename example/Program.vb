@@ -1,11 +1,6 @@
 ' Does Excel's part for the add-in: starts it as Excel does, carries out the user's actions read
 ' from standard input, one a line, and unloads it at the end of input, printing the Insert menu,
 ' the active cell and the sheet's embedded objects after each step.
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-Imports Microsoft.Office.Core
-Imports Excel = Microsoft.Office.Interop.Excel
 
 Module Program
     Private ReadOnly excelApp As New Excel.Application

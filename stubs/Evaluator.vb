@@ -1,6 +1,5 @@
 ' Part of the stand-in for Microsoft Excel: what its Evaluate computes, for the formulas the add-in
 ' hands it.
-Imports System.Globalization
 
 Namespace Microsoft.Office.Interop.Excel
 

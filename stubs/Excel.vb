@@ -1,9 +1,5 @@
 ' Stand-in for Microsoft Excel (Microsoft.Office.Interop.Excel), the host program, which does not
 ' run here: only what the add-in calls, enough for its jobs to run against books kept in memory.
-Imports System.Collections.Generic
-Imports System.Globalization
-Imports System.IO
-Imports Microsoft.Office.Core
 
 Namespace Microsoft.Office.Interop.Excel
 

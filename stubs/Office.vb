@@ -1,6 +1,5 @@
 ' Stand-in for Microsoft Office's command bars (Microsoft.Office.Core), which are not to be had
 ' here: only what the add-in calls, enough for its menu button to be added, clicked and removed.
-Imports System.Collections.Generic
 
 Namespace Microsoft.Office.Core
 

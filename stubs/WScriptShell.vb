@@ -1,7 +1,5 @@
 ' Stand-in for Windows' scripting shell, the COM object WScript.Shell, which is not here: the two
 ' members the add-in calls, handed on to Microsoft.Win32.Registry.
-Imports System.Runtime.InteropServices
-Imports Microsoft.Win32
 
 Namespace IWshRuntimeLibrary
 

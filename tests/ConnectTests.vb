@@ -1,6 +1,3 @@
-Imports Xunit
-Imports Excel = Microsoft.Office.Interop.Excel
-Imports Microsoft.Office.Core
 
 Public Class ConnectTests
 

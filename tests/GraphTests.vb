@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports System.Windows.Forms
-Imports Xunit
-Imports Excel = Microsoft.Office.Interop.Excel
 
 Public Class GraphTests
 

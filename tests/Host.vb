@@ -1,12 +1,6 @@
 ' Runs a test's steps on one thread with a Windows Forms message loop, as Excel runs the add-in,
 ' closes each message box that they show and keeps its text. Each test runs in a process of its
 ' own (tests/run.sh), since the add-in keeps its state in modules.
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-Imports ExcelFunctionGraph1
-Imports Microsoft.Office.Core
-Imports Excel = Microsoft.Office.Interop.Excel
 
 Friend Module Host
     Friend Const DialogButton As String = "関数グラフ(&U)..."

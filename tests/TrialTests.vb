@@ -1,6 +1,3 @@
-Imports ExcelFunctionGraph1
-Imports Xunit
-Imports Excel = Microsoft.Office.Interop.Excel
 
 Public Class TrialTests
     Private Const Data As String = "HKCU\Software\LANLARO\ExcelFunctionGraph\DATA628\"
