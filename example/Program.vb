@@ -8,8 +8,8 @@ Module Program
     Private custom As Array = New Object() {}
 
     Sub Main()
-        Console.OutputEncoding = System.Text.Encoding.UTF8
-        Console.InputEncoding = System.Text.Encoding.UTF8
+        Console.OutputEncoding = New System.Text.UTF8Encoding(False)
+        Console.InputEncoding = New System.Text.UTF8Encoding(False)
         ' A message box is printed and closed, so that the run goes on without a desktop.
         Dim boxes As New System.Windows.Forms.Timer With {.Interval = 200, .Enabled = True}
         AddHandler boxes.Tick, AddressOf CloseMessageBoxes
