@@ -1,5 +1,6 @@
-' Stand-in for Microsoft Office's command bars (Microsoft.Office.Core), which are not to be had
-' here: only what the add-in calls, enough for its menu button to be added, clicked and removed.
+' Part of the stand-in for Microsoft Excel: its command bars (Microsoft.Office.Core), which are not
+' to be had here. Only what the add-in calls, enough for its menu button to be added, clicked and
+' removed.
 
 Namespace Microsoft.Office.Core
 
@@ -44,12 +45,6 @@ Namespace Microsoft.Office.Core
                     Return found
                 End If
                 Return List(CInt(Index) - 1)
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
             End Get
         End Property
 
