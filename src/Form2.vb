@@ -586,6 +586,8 @@ J501x:
             With .ActiveSheet.OLEObjects
                 .Add(Filename:=tmpFullName, Link:=False, DisplayAsIcon:=False).Select()
             End With
+            .Workbooks(tmpBookName).Close()
+            Kill(tmpFullName)
 
         End With
     End Sub

@@ -50,9 +50,9 @@ Module Module1
         Dim ch As Object
         tsu = 0
         Dim Hk As Object
-        Hk = 0
         For I2 = 1 To str0.Length
             ch = Mid(str0, I2, 1)
+            Hk = 0
             i = startp
             Do While Not (i > str1.Length) AndAlso (Not (ch = Mid(str1, i, 1)) Or Hk > 0)
                 If "(" = Mid(str1, i, 1) Then

@@ -88,6 +88,8 @@ Module Module4
                 Next
             Catch ex As Exception
                 MsgBox("名前の複製でエラーがありました")
+                bWS.Close(SaveChanges:=False)
+                .ScreenUpdating = True
                 Exit Sub
             End Try
 
@@ -127,6 +129,9 @@ Module Module4
                 applicationObject11.Calculation = Excel.XlCalculation.xlCalculationAutomatic
             Catch ex As Exception
                 MsgBox(ex.ToString)
+                bWS.Close(SaveChanges:=False)
+                applicationObject11.Calculation = Excel.XlCalculation.xlCalculationAutomatic
+                .ScreenUpdating = True
                 Exit Sub
             End Try
 

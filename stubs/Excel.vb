@@ -229,7 +229,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
 
         ''' <summary>Closes the book; the book active before it becomes active again.</summary>
-        Public Sub Close()
+        Public Sub Close(Optional ByVal SaveChanges As Object = Nothing)
             App.Workbooks.Order.Remove(Me)
         End Sub
     End Class
@@ -249,8 +249,15 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        ''' <summary>Defines a name, or replaces the one of that name; a number is kept as "=" and the number.</summary>
+        ''' <summary>
+        ''' Defines a name, or replaces the one of that name; a number is kept as "=" and the number. As in
+        ''' Excel, a name that is not a letter, "_" or "\" followed by letters, digits, "_" and ".", or that
+        ''' reads as a cell (R, C, X1, R1C1), fails.
+        ''' </summary>
         Public Function Add(Optional ByVal Name As String = Nothing, Optional ByVal RefersToR1C1 As Object = Nothing) As Name
+            If Not Regex.IsMatch(Name, "^[\p{L}_\\][\p{L}\p{Nd}_.]*$") OrElse Regex.IsMatch(Name, "^([A-Za-z]{1,3}\d+|[RrCc]|[Rr]\d*[Cc]\d*)$") Then
+                Throw New COMException("名前が正しくありません。", -2146827284)
+            End If
             Dim found = Find(Name)
             If found Is Nothing Then
                 found = New Name With {.Name = Name}

@@ -72,6 +72,16 @@ Public Class GraphTests
                 ShownDialog().Button2.PerformClick()
                 excelApp.TypeIntoActiveCell("graph(x,{x,0,1})")
                 Assert.NotNull(ShownDialog())
+
+                ' Excel takes no name R for the variable: the failure is shown, and Excel is left
+                ' as it was, with no temporary book open.
+                excelApp.TypeIntoActiveCell("graph(r^2,{r,0,1})")
+                ShownDialog().Button1.PerformClick()
+                Assert.Contains("名前が正しくありません。", Messages.Single())
+                Assert.Same(userBook, excelApp.ActiveWorkbook)
+                Assert.Throws(Of ArgumentException)(Function() excelApp.Workbooks("Book3"))
+                Assert.True(excelApp.ScreenUpdating)
+                Assert.Equal(Excel.XlCalculation.xlCalculationAutomatic, excelApp.Calculation)
             End Sub)
     End Sub
 
@@ -183,6 +193,12 @@ Public Class GraphTests
                 dialog.Button3.PerformClick()
                 Assert.Equal(64, dialog.Height)
             End Sub)
+    End Sub
+
+    <Fact> Public Sub FindXHiSkipsOnlyWhatParenthesesEnclose()
+        Assert.Equal(6, ExcelFunctionGraph1.FindXHi("+", "(a+b)+c", 1))
+        ' The unclosed "(" met while looking for "+" does not hide the "-" before it.
+        Assert.Equal(2, ExcelFunctionGraph1.FindXHi("+-", "a-b(c", 1))
     End Sub
 
     <Fact> Public Sub CloseButtonHidesTheDialogUntilNextGraphText()
