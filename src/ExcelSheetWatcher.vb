@@ -29,7 +29,6 @@ Public Class ExcelSheetWatcher
     End Sub
 
     Private Sub myAppQ_SheetChange_1(ByVal Sh As Object, ByVal Target As Microsoft.Office.Interop.Excel.Range) Handles myAppQ.SheetChange
-        Dim Cad(2, 2) As Integer
         Dim T1 As String
 
         ' A multi-cell edit gives an array rather than a String, so such edits are ignored.

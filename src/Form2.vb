@@ -69,7 +69,7 @@ Public Class Form2
     ''' active cell has moved.
     ''' </summary>
     Public Sub SendAppObj(ByVal sender As Object, ByVal SelStr As String)
-        applicationObject3 = CType(sender, Excel.Application)
+        applicationObject3 = sender
         SelectStr = SelStr
     End Sub
 
@@ -85,13 +85,12 @@ Public Class Form2
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim ScreenWidth As Decimal = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width / 3
         Dim ZikuName As String
-        Dim ZikuData As Integer
         Dim i As Integer
         Dim X As Integer
         Dim ZikuMax As Decimal
         Dim ZikuMin As Decimal
 
-        Dim ko, ka, kusi, kagi As Integer
+        Dim ko, kusi, kagi As Integer
 
         Dim t0, t1, t3, t4 As String
         Dim ZikuXkazu As Integer
@@ -133,7 +132,7 @@ Public Class Form2
                 If PRow <> NowRow OrElse PColumn <> NowColumn Then moveCellOK = True
             End If
             If moveCellOK Then
-                SelectStr = CStr(.ActiveCell.Formula)
+                SelectStr = .ActiveCell.Formula
             End If
         End With
         ' SelectStr must already be set by SendAppObj; empty text does nothing.

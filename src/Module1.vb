@@ -2,7 +2,6 @@ Option Explicit On
 Imports Microsoft.Office.Interop
 
 Module Module1
-    Private WorkFileN As String
     ''' <summary>
     ''' Only flag slots 1 to MaxMuxx - 1 are accepted. Slots 0 and MaxMuxx are rejected.
     ''' </summary>
@@ -195,7 +194,7 @@ Module Module1
     ''' </summary>
     Public Function get_nameFromApp(ByRef sender As Object, ByRef namep As String) As String
         Try
-            get_nameFromApp = CType(sender.ActiveWorkbook.Names(namep).Value, String)
+            get_nameFromApp = sender.ActiveWorkbook.Names(namep).Value
         Catch e As Exception
             get_nameFromApp = ""
         End Try

@@ -45,7 +45,6 @@ Module Module4
         Dim rnames As Object
         Dim SheetObj As Object
         Dim SerCol As Object
-        Dim aFSheet As Object
 
         Dim Sheettemp As String
         Dim CellCount As Integer
@@ -143,17 +142,13 @@ Module Module4
 
             chartapp.SetSourceData(Source:=applicationObject11.Sheets("Sheet1").Range(applicationObject11.Sheets("Sheet1").Cells(1, 1), applicationObject11.Sheets("Sheet1").Cells(CellCount, FFCount + 1)), PlotBy:=Excel.XlRowCol.xlColumns)
 
-            Dim ssx, ssy As Integer
-            ssx = 0
-            ssy = 0
             For i = 1 To FFCount
 
                 SerCol = chartapp.SeriesCollection(i)
                 Try
                     SerCol.Name = XYName(i)
-                    ' ssx is always 0, so this is column 2i, matching the layout written above.
-                    SerCol.XValues = "=" & Sheettemp & "!R1C" & (i - ssx) * 2 & ":R" & CellCount + 1 & "C" & (i - ssx) * 2
-                    SerCol.Values = "=" & Sheettemp & "!R1C" & (i - ssx) * 2 + 1 & ":R" & CellCount + 1 & "C" & (i - ssx) * 2 + 1
+                    SerCol.XValues = "=" & Sheettemp & "!R1C" & i * 2 & ":R" & CellCount + 1 & "C" & i * 2
+                    SerCol.Values = "=" & Sheettemp & "!R1C" & i * 2 + 1 & ":R" & CellCount + 1 & "C" & i * 2 + 1
                 Catch ex As Exception
                     MsgBox(ex.ToString)
                 End Try
@@ -205,7 +200,7 @@ Module Module4
             bookname = .ActiveWorkbook.Name
             .ActiveWorkbook.Close()
             Try
-                aFSheet = .ActiveSheet.OLEObjects.Add(Filename:=oldbookname, Link:=False, DisplayAsIcon:=False).Select()
+                .ActiveSheet.OLEObjects.Add(Filename:=oldbookname, Link:=False, DisplayAsIcon:=False).Select()
             Catch ex As Exception
                 MsgBox(ex.ToString)
                 .ScreenUpdating = True
