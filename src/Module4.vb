@@ -140,7 +140,7 @@ Module Module4
             Dim chartapp = .ActiveChart
             chartapp.ChartType = Excel.XlChartType.xlXYScatterSmoothNoMarkers
 
-            chartapp.SetSourceData(Source:=applicationObject11.Sheets("Sheet1").Range(applicationObject11.Sheets("Sheet1").Cells(1, 1), applicationObject11.Sheets("Sheet1").Cells(CellCount, FFCount + 1)), PlotBy:=Excel.XlRowCol.xlColumns)
+            chartapp.SetSourceData(Source:=applicationObject11.Sheets(Sheettemp).Range(applicationObject11.Sheets(Sheettemp).Cells(1, 1), applicationObject11.Sheets(Sheettemp).Cells(CellCount, FFCount + 1)), PlotBy:=Excel.XlRowCol.xlColumns)
 
             For i = 1 To FFCount
 
