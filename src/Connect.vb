@@ -240,7 +240,7 @@ Public Class Connect
     Private Sub menuw()
         Dim control As Object
         Dim controls As Object
-        Dim removelist As Integer
+        Dim ChartMenuIndex As Integer
         Dim TopMenu As Integer
 
         Dim mypicturedisp As stdole.IPictureDisp
@@ -267,12 +267,12 @@ Public Class Connect
             ' its items have these exact captions.
             controls = applicationObject.CommandBars("Worksheet Menu Bar").Controls("挿入(&I)")
 
-            removelist = -1
+            ChartMenuIndex = -1
             TopMenu = -1
             For Each control In controls.Controls
 
                 If control.Caption = "グラフ(&H)..." Then
-                    removelist = control.Index
+                    ChartMenuIndex = control.Index
 
                 End If
 
@@ -285,9 +285,9 @@ Public Class Connect
             ' directly after the chart item.
             If TopMenu <> -1 Then
                 MyCmdBar = controls.Controls("関数グラフ(&U)...")
-            ElseIf removelist <> -1 Then
+            ElseIf ChartMenuIndex <> -1 Then
 
-                MyCmdBar = controls.Controls.Add(Type:=MsoControlType.msoControlButton, Before:=removelist + 1)
+                MyCmdBar = controls.Controls.Add(Type:=MsoControlType.msoControlButton, Before:=ChartMenuIndex + 1)
                 With MyCmdBar
                     .Caption = "関数グラフ(&U)..."
                     .OnAction = "!<ExcelFunctionGraph1.Connect>"
