@@ -14,8 +14,8 @@ Public Class ExcelSheetWatcher
     ''' <summary>
     ''' SheetChange is handled only after the caller assigns this.
     ''' </summary>
-    Public WithEvents myAppQ As Excel.Application
-    Private formtt As Form2
+    Public WithEvents myApp As Excel.Application
+    Private graphDialog As Form2
     Private Const MOKakkoBefore As String = "{"
     Private Const MOKakkoAfter As String = "}"
 
@@ -24,11 +24,11 @@ Public Class ExcelSheetWatcher
 
 
     Sub New()
-        formtt = New Form2
+        graphDialog = New Form2
 
     End Sub
 
-    Private Sub myAppQ_SheetChange_1(ByVal Sh As Object, ByVal Target As Microsoft.Office.Interop.Excel.Range) Handles myAppQ.SheetChange
+    Private Sub myApp_SheetChange(ByVal Sh As Object, ByVal Target As Microsoft.Office.Interop.Excel.Range) Handles myApp.SheetChange
         Dim T1 As String
 
         ' A multi-cell edit gives an array rather than a String, so such edits are ignored.
@@ -91,36 +91,36 @@ Public Class ExcelSheetWatcher
         End If
 
         ' This is sent on every match, including when the form is already open.
-        formtt.SendAppObj(myAppQ, InStr)
+        graphDialog.SendAppObj(myApp, InStr)
 
-        formtt.SendCellAddress(PRow, Pcolumn)
+        graphDialog.SendCellAddress(PRow, Pcolumn)
 
         If Get_MuxF(2) = 0 Then
-            formtt.Show()
+            graphDialog.Show()
             Set_MuxF(2, 1)
         End If
 
     End Sub
 
     Public Sub UseForm()
-        formtt.SendAppObj(myAppQ, "")
+        graphDialog.SendAppObj(myApp, "")
 
         ' Row and column 0 name no worksheet cell.
-        formtt.SendCellAddress(0, 0)
+        graphDialog.SendCellAddress(0, 0)
 
         If Get_MuxF(2) = 0 Then
-            formtt.Show()
+            graphDialog.Show()
             Set_MuxF(2, 1)
         End If
     End Sub
 
     ''' <summary>
-    ''' StrJob and UseForm use formtt, so neither may run after this.
+    ''' StrJob and UseForm use graphDialog, so neither may run after this.
     ''' </summary>
     Public Sub CloseForm()
 
-        formtt.Close()
-        formtt = Nothing
+        graphDialog.Close()
+        graphDialog = Nothing
 
 
     End Sub

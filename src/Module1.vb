@@ -226,10 +226,10 @@ Module Module1
     End Function
 
     Public Sub Setup_App_XEvent(ByRef applicationObject)
-        myAppW.myAppQ = applicationObject
+        myAppW.myApp = applicationObject
     End Sub
     Public Sub Remove_App_XEvent()
-        myAppW.myAppQ = Nothing
+        myAppW.myApp = Nothing
     End Sub
 
     Public Sub UseFormBegin()
