@@ -13,7 +13,7 @@ Imports Microsoft.VisualBasic
 ''' </summary>
 Public Class Form2
     Inherits System.Windows.Forms.Form
-    Private applicationObject3 As Excel.Application
+    Private applicationObject As Excel.Application
     Private SelectStr As String
 
     Const MOKakkoBefore As String = "{"
@@ -69,7 +69,7 @@ Public Class Form2
     ''' active cell has moved.
     ''' </summary>
     Public Sub SendAppObj(ByVal sender As Object, ByVal SelStr As String)
-        applicationObject3 = sender
+        applicationObject = sender
         SelectStr = SelStr
     End Sub
 
@@ -106,11 +106,11 @@ Public Class Form2
         Dim tmpStr2 As String
         Dim tmpValue3 As Object
         Dim tmpStr3 As String
-        Dim Zicku_Comm As Decimal
+        Dim ZikuStep As Decimal
         Dim NowRow, NowColumn As Integer
         Dim moveCellOK As Boolean
         moveCellOK = False
-        With applicationObject3
+        With applicationObject
             NowRow = .ActiveCell.Row
             NowColumn = .ActiveCell.Column
             ' When Excel moves the cursor after Enter, the cell it would have moved to from
@@ -230,7 +230,7 @@ Public Class Form2
         ' Equal min and max give 0.
         If ZikuXkazu = 2 Then
             tmpStr = Mid(t4, kusi + 1, t4.Length - kusi)
-            With applicationObject3
+            With applicationObject
                 ' The literal is parsed first, and the Evaluate result replaces it only when it is
                 ' not a COM object. If both fail, the bound stays 0.
                 tmpValue = .Evaluate(tmpStr)
@@ -263,7 +263,7 @@ Public Class Form2
                     MsgBox(ex0.ToString())
                 End Try
                 Try
-                    Zicku_Comm = (ZikuMax - ZikuMin) / ScreenWidth
+                    ZikuStep = (ZikuMax - ZikuMin) / ScreenWidth
                 Catch ex As Exception
                     MsgBox(ex.ToString())
                 End Try
@@ -273,7 +273,7 @@ Public Class Form2
             kagi = FindX(",", t4, kusi + 1)
             tmpStr = Mid(t4, kusi + 1, kagi - kusi - 1)
             tmpStr3 = Mid(t4, kagi + 1, t4.Length - kagi)
-            With applicationObject3
+            With applicationObject
                 tmpValue = .Evaluate(tmpStr)
                 Try
                     ZikuMax = Decimal.Parse(tmpStr)
@@ -306,14 +306,14 @@ Public Class Form2
 
                 tmpValue3 = .Evaluate(tmpStr3)
                 Try
-                    Zicku_Comm = Decimal.Parse(tmpStr3)
+                    ZikuStep = Decimal.Parse(tmpStr3)
                 Catch ex As Exception
                 End Try
 
                 Try
                     If tmpValue3.GetType().Name = "__ComObject" Then
                     Else
-                        Zicku_Comm = CDec(tmpValue3)
+                        ZikuStep = CDec(tmpValue3)
                     End If
                 Catch ex0 As Exception
                     MsgBox(ex0.ToString())
@@ -419,9 +419,9 @@ J501x:
         Try
             Remove_App_XEvent()
             ' The title texts are passed even when the expanded panel is hidden.
-            SetAppObjM4(applicationObject3, TextBox1.Text, TextBox2.Text, TextBox3.Text)
-            GraphDrowS(ZikuXkazu, ZikuXName, ZikuXData, ZikuXData2, ZikuXXs, ZikuName, ZikuMin, ZikuMax, Zicku_Comm)
-            Setup_App_XEvent(applicationObject3)
+            SetAppObjM4(applicationObject, TextBox1.Text, TextBox2.Text, TextBox3.Text)
+            GraphDrowS(ZikuXkazu, ZikuXName, ZikuXData, ZikuXData2, ZikuXXs, ZikuName, ZikuMin, ZikuMax, ZikuStep)
+            Setup_App_XEvent(applicationObject)
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try
@@ -429,7 +429,7 @@ J501x:
     End Sub
 
     Private Sub testGraph()
-        With applicationObject3
+        With applicationObject
             .Workbooks.Add()
 
             .Range("D8").Select()
@@ -481,7 +481,7 @@ J501x:
 
         Dim SelObj As Object
         Dim valueObj As Object 'variant
-        SelObj = applicationObject3.Selection
+        SelObj = applicationObject.Selection
         Try
             ' A selection that is not a COM object shows its type name and exits before scaleWH is
             ' updated.
@@ -519,7 +519,7 @@ J501x:
     End Sub
 
     Private Sub Button4_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        With applicationObject3
+        With applicationObject
             .Workbooks.Add()
 
             .Range("D8").Select()
@@ -559,7 +559,7 @@ J501x:
     End Sub
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        With applicationObject3
+        With applicationObject
             If Not .ActiveWorkbook Is Nothing Then
                 .ActiveWorkbook.Save()
             Else
@@ -569,7 +569,7 @@ J501x:
     End Sub
 
     Private Sub Button4_Click_2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
-        With applicationObject3
+        With applicationObject
             Dim tmpBook As Excel.Workbook
             Dim tmpFullName As String
             Dim tmpBookName As String

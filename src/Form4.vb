@@ -3,17 +3,17 @@
 ''' and opens the graph dialog; when it closes the menu may open it again.
 ''' </summary>
 Public Class Form4
-    Private applicationObject4 As Object
+    Private applicationObject As Object
 
     ''' <summary>
     ''' sender is the Excel application that the sheet watcher is hooked to.
     ''' </summary>
     Public Sub SendAppObj(ByVal sender As Object)
-        applicationObject4 = sender
+        applicationObject = sender
     End Sub
 
     Private Sub Form4_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Setup_App_XEvent(applicationObject4)
+        Setup_App_XEvent(applicationObject)
         UseFormBegin()
     End Sub
 

@@ -6,7 +6,7 @@ Imports Microsoft.Office.Core
 
 Module Module4
 	
-    Private applicationObject11 As Object
+    Private applicationObject As Object
     Private ChartTitle, AxisTitleCategory, AxisTitleValue As String
 
     '''<summary>
@@ -17,7 +17,7 @@ Module Module4
     ''' <param name="pAxisTitleCategory">項目軸名</param>
     ''' <param name="pAxisTitleValue">数値軸名</param>
     Sub SetAppObjM4(ByVal inObj As Object, ByVal pChartTitle As String, ByVal pAxisTitleCategory As String, ByVal pAxisTitleValue As String)
-        applicationObject11 = inObj
+        applicationObject = inObj
         ChartTitle = pChartTitle
         AxisTitleCategory = pAxisTitleCategory
         AxisTitleValue = pAxisTitleValue
@@ -57,7 +57,7 @@ Module Module4
         ' of zero throws here.
         CellCount = Convert.ToInt32((MaxV - MinV) / StepV)
 
-        With applicationObject11
+        With applicationObject
             namecount = .ActiveWorkbook.Names.Count
             ReDim nameary(namecount)
             ReDim refersary(namecount)
@@ -98,7 +98,7 @@ Module Module4
 
             xstart = MinV
             Try
-                applicationObject11.Calculation = Excel.XlCalculation.xlCalculationManual
+                applicationObject.Calculation = Excel.XlCalculation.xlCalculationManual
                 For j = 0 To CellCount
                     ' The variable name is re-added at each step with the current x, so formulas
                     ' that use it evaluate at that x.
@@ -111,12 +111,12 @@ Module Module4
                     For i = 1 To FFCount
                         ' When no x formula is used, the stepped value itself is the x.
                         If xyformula(i) = True Then
-                            SheetObj.Cells(l, i + i).Value = applicationObject11.Evaluate(XStr(i))
+                            SheetObj.Cells(l, i + i).Value = applicationObject.Evaluate(XStr(i))
                         Else
                             SheetObj.Cells(l, i + i).Value = xstart
                         End If
 
-                        SheetObj.Cells(l, i + i + 1).Value = applicationObject11.Evaluate(YStr(i))
+                        SheetObj.Cells(l, i + i + 1).Value = applicationObject.Evaluate(YStr(i))
 
                     Next
                     xstart += StepV
@@ -125,11 +125,11 @@ Module Module4
                 '大きな表のデータ範囲の設定
                 SheetObj.Range(SheetObj.Cells(1, 1), SheetObj.Cells(CellCount + 1, FFCount + 1)).Select()
 
-                applicationObject11.Calculation = Excel.XlCalculation.xlCalculationAutomatic
+                applicationObject.Calculation = Excel.XlCalculation.xlCalculationAutomatic
             Catch ex As Exception
                 MsgBox(ex.ToString)
                 bWS.Close(SaveChanges:=False)
-                applicationObject11.Calculation = Excel.XlCalculation.xlCalculationAutomatic
+                applicationObject.Calculation = Excel.XlCalculation.xlCalculationAutomatic
                 .ScreenUpdating = True
                 Exit Sub
             End Try
@@ -140,7 +140,7 @@ Module Module4
             Dim chartapp = .ActiveChart
             chartapp.ChartType = Excel.XlChartType.xlXYScatterSmoothNoMarkers
 
-            chartapp.SetSourceData(Source:=applicationObject11.Sheets(Sheettemp).Range(applicationObject11.Sheets(Sheettemp).Cells(1, 1), applicationObject11.Sheets(Sheettemp).Cells(CellCount, FFCount + 1)), PlotBy:=Excel.XlRowCol.xlColumns)
+            chartapp.SetSourceData(Source:=applicationObject.Sheets(Sheettemp).Range(applicationObject.Sheets(Sheettemp).Cells(1, 1), applicationObject.Sheets(Sheettemp).Cells(CellCount, FFCount + 1)), PlotBy:=Excel.XlRowCol.xlColumns)
 
             For i = 1 To FFCount
 
@@ -214,7 +214,7 @@ Module Module4
 
         ' The selection is the object embedded above. It is halved in size while its top-left
         ' corner stays fixed.
-        SerCol = applicationObject11.Selection.ShapeRange
+        SerCol = applicationObject.Selection.ShapeRange
         SerCol.ScaleWidth(0.5, MsoTriState.msoFalse, MsoScaleFrom.msoScaleFromTopLeft)
         SerCol.ScaleHeight(0.5, MsoTriState.msoFalse, MsoScaleFrom.msoScaleFromTopLeft)
         SerCol = Nothing
