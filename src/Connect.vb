@@ -5,7 +5,6 @@ Imports Extensibility
 Imports System.Runtime.InteropServices
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Interop.Excel
-Imports System.Data.OleDb
 Imports System.Windows.Forms
 
 ''' <summary>

@@ -1,7 +1,5 @@
 Option Strict Off
 Option Explicit On
-Imports System.ComponentModel.Design
-Imports System.Diagnostics.SymbolStore
 Imports System.Windows.Forms
 
 Imports Microsoft.Office.Core
